@@ -72,6 +72,7 @@ Module modBackup
     End Sub
 
     Public Sub doBackup(ByVal fname As String)
+        On Error Resume Next
         Err.Number = 0
 
         ' The SQL backup writes fle into this folder, so the folder must exist first.
@@ -105,6 +106,7 @@ Module modBackup
     End Sub
 
     Public Sub doRestore(ByVal fle As String)
+        On Error Resume Next
         Err.Number = 0
         With modBackup.oRestore
             .Files() = fle
@@ -126,13 +128,13 @@ Module modBackup
         MsgBox(message)
     End Sub
 
-    Public Sub obackup_Percentage(ByVal message As String, ByVal percent As Integer)
+    Public Sub obackup_Percentage(ByVal message As String, ByVal percent As Integer) Handles oBackup.PercentComplete
 
         frmProgress.ProgressBar1.Value = percent
 
     End Sub
 
-    Public Sub oRestore_Percentage(ByVal message As String, ByVal percent As Integer)
+    Public Sub oRestore_Percentage(ByVal message As String, ByVal percent As Integer) Handles oRestore.PercentComplete
 
         frmProgress.ProgressBar1.Value = percent
 
