@@ -5,8 +5,15 @@ Public Class frmProgress
     Private Sub frmProgress_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         GetSysDefaults()
         Me.Archive1.DefaultEncryption = Dart.PowerTCP.Zip.Encryption.None
-        ' Kills the running application and starts Timer1, which starts the backup worker later.
-        GoBackup()
+        If isBackUp Then
+            ' Kills the running application and starts Timer1, which starts the backup worker later.
+            GoBackup()
+        ElseIf OFD1.ShowDialog() = DialogResult.OK Then
+            ZipFile = OFD1.FileName
+            BWrestore.RunWorkerAsync()
+        Else
+            Me.Close()
+        End If
     End Sub
 
     Private Sub BWBackup_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BWBackup.DoWork
@@ -71,7 +78,7 @@ Public Class frmProgress
         BWrestore.ReportProgress(10)
         Me.Archive1.Password = pwd
         Me.Archive1.Open(ZipFile)
-        Me.Archive1.Unzip("C:\Temp\TotalPestv2")
+        Me.Archive1.Unzip("C:\Temp\TotalFishv2")
         If Err.Number <> 0 Then
             MsgBox("There was an error when trying to restore your data. Make sure you have entered a correct password." & vbNewLine & vbNewLine & Err.Description)
             Application.Exit()
@@ -104,12 +111,12 @@ Public Class frmProgress
             If fileInfo2.Extension = ".bak" Then
             Else
                 'Copy file to target directory 
-                fileInfo2.CopyTo(letPath & "\" & fileInfo2.Name)
+                fileInfo2.CopyTo(Path.Combine(letPath, fileInfo2.Name))
             End If
 
         Next fileInfo2
         BWrestore.ReportProgress(60)
-        doRestore("C:\Temp\TotalFishv2\dbBackup.bak")
+        doRestore(Path.Combine("C:\Temp\TotalFishv2", "dbBackup.bak"))
         BWrestore.ReportProgress(100)
     End Sub
 
