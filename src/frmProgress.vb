@@ -21,6 +21,11 @@ Public Class frmProgress
         BWBackup.ReportProgress(25)
         ' Must finish first, because it writes the .bak file that is added to the archive next.
         doBackup(fle)
+        ' doBackup has shown its own message when the database backup failed.
+        If Err.Number <> 0 Then
+            e.Cancel = True
+            Exit Sub
+        End If
         BWBackup.ReportProgress(50)
         Dim SplitLoc As Array
         ' foldersToAdd ends in "||", so a letPath of D:\Data splits into "D:\Data" and an empty
@@ -51,6 +56,14 @@ Public Class frmProgress
     End Sub
 
     Private Sub BWBackup_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BWBackup.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            MsgBox("There was a problem backing up the data. Try again. If you receive this error again contact support." & vbNewLine & vbNewLine & e.Error.Message)
+        End If
+        ' Without a finished archive there is nothing to send to support.
+        If e.Cancelled OrElse e.Error IsNot Nothing Then
+            Me.Close()
+            Exit Sub
+        End If
         Me.ProgressBar1.Value = 100
         Me.Visible = False
         frmMailSupport.Show()
@@ -73,7 +86,8 @@ Public Class frmProgress
 
     Private Sub BWrestore_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BWrestore.DoWork
         Dim pwd As String = InputBox("Enter password.", AppTitle & "Restore Utility")
-        ' From here an error does not stop the work; only the open and unzip result is checked.
+        ' From here an error does not stop the work; it is checked after the unzip, the copy and the
+        ' database restore.
         On Error Resume Next
         BWrestore.ReportProgress(10)
         Me.Archive1.Password = pwd
@@ -115,8 +129,15 @@ Public Class frmProgress
             End If
 
         Next fileInfo2
+        If Err.Number <> 0 Then
+            MsgBox("There was an error when trying to restore your data." & vbNewLine & vbNewLine & Err.Description)
+            e.Cancel = True
+            Exit Sub
+        End If
         BWrestore.ReportProgress(60)
         doRestore(Path.Combine("C:\Temp\TotalFishv2", "dbBackup.bak"))
+        ' doRestore has shown its own message when the database restore failed.
+        e.Cancel = Err.Number <> 0
         BWrestore.ReportProgress(100)
     End Sub
 
@@ -139,6 +160,10 @@ Public Class frmProgress
     ''' The bar is set to 100 here because the progress handler ignores the final report.
     ''' </summary>
     Private Sub BWrestore_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BWrestore.RunWorkerCompleted
+        If e.Cancelled Then
+            Me.Close()
+            Exit Sub
+        End If
         Me.ProgressBar1.Value = 100
         MsgBox("Restore process complete. Check your data.", MsgBoxStyle.Information, MdlSettings.AppName)
         Me.Close()

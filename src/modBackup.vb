@@ -14,12 +14,13 @@ Module modBackup
     Dim oSQLServer As New SQLDMO.SQLServer
     Private WithEvents oBackup As New SQLDMO.Backup
     Private WithEvents oRestore As New SQLDMO.Restore
-    Public ProcName As String = "TotalFish v2"
+    Public ProcName As String = "TotalFishv2"
     Private Const _BACKUPFILE As String = "G:\testBU.bak"
     Private Const _INSTANCE As String = ".\SQLEXPRESS"
 
-    Private Const _USER As String = "backup_user"
-    Private Const _PWD As String = "YOUR_PASSWORD"
+    ' The SQL Server login comes from the application settings (TSbackup.exe.config).
+    Private ReadOnly _USER As String = My.Settings.SqlUser
+    Private ReadOnly _PWD As String = My.Settings.SqlPassword
     Private Const _DATABASE As String = "TFData"
     Public fle As String = "C:\Temp\TotalFishv2\dbBackup.bak"
     Public foldersToAdd As String
@@ -34,11 +35,14 @@ Module modBackup
         If Not (File.Exists("C:\Windows\System32\ZalmeVik\TFdefaults.txt")) Then
             MsgBox("You cannot run a backup until you have set your system defaults")
             Application.Exit()
+            ' Application.Exit does not stop frmProgress_Load, which would go on to the backup.
+            End
         Else
             Dim sr As System.IO.StreamReader
             sr = File.OpenText("C:\Windows\System32\ZalmeVik\TFdefaults.txt")
 
             Dim strdefaults As String = sr.ReadToEnd()
+            sr.Close()
 
             Dim SplitLoc As Array
             SplitLoc = Split(strdefaults, "**")
@@ -49,8 +53,6 @@ Module modBackup
 
         End If
 
-        ' Application.Exit does not end this method, so this line still runs when the defaults
-        ' file is missing.
         foldersToAdd = letPath & "||"
     End Sub
 

@@ -61,12 +61,9 @@ Public Class JobTests
         Assert.True(Program.WaitForExit(30000), "The program did not end.")
     End Sub
 
-    Private Sub Backup(ByVal ParamArray dialogs As String())
+    Private Sub Backup()
         Start("")
         Answer("TSbackup")
-        For Each title As String In dialogs
-            Answer(title)
-        Next
         Answer("Mail Support")
         Ends()
     End Sub
@@ -83,8 +80,8 @@ Public Class JobTests
 
     <Fact>
     Public Sub Backup_EndsTheApplication_ZipsDatabaseAndDataFolder()
-        File.Copy("/bin/sleep", Path.Combine(Work, "TotalFish v2"))
-        Dim app As Process = Run(Path.Combine(Work, "TotalFish v2"), "60")
+        File.Copy("/bin/sleep", Path.Combine(Work, "TotalFishv2"))
+        Dim app As Process = Run(Path.Combine(Work, "TotalFishv2"), "60")
         Backup()
         Assert.True(app.HasExited)
         Using archive As ZipArchive = ZipFile.OpenRead(Zip)
@@ -117,18 +114,29 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Restore_OfNoZip_ShowsTheErrorAndEnds()
+    Public Sub Restore_OfNoZipOrIntoNoDataFolder_ShowsTheErrorAndEnds()
         File.WriteAllText(Path.Combine(Work, "bad.zip"), "no zip")
         Restore(Path.Combine(Work, "bad.zip"), "TSbackup")
         Assert.Equal("alpha", File.ReadAllText(Path.Combine(Data, "a.txt")))
+        Backup()
+        Directory.Delete(Data, True)
+        File.WriteAllText(Database, "database two")
+        Restore(Zip, "TSbackup")
+        Assert.Equal("database two", File.ReadAllText(Database))
     End Sub
 
     <Fact>
-    Public Sub SqlFailures_ShowTheirMessages_AndTheJobsGoOn()
+    Public Sub SqlFailures_ShowTheirMessages_AndEndTheJobs()
         Sql = Path.Combine(Work, "no server")
-        Backup("Message")
-        Restore(Zip, "Message", "TotalFish v2")
-        Assert.Equal("database one", File.ReadAllText(Database))
+        Start("")
+        Answer("TSbackup")
+        Answer("Message")
+        Ends()
+        Assert.False(File.Exists(Zip))
+        Sql = Path.Combine(Work, "sql")
+        Backup()
+        Sql = Path.Combine(Work, "no server")
+        Restore(Zip, "Message")
     End Sub
 
 End Class

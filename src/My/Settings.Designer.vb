@@ -43,6 +43,24 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("backup_user")>  _
+        Public ReadOnly Property SqlUser() As String
+            Get
+                Return CType(Me("SqlUser"),String)
+            End Get
+        End Property
+        
+        'Has no default, so that the password stands only in TSbackup.exe.config.
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+        Public ReadOnly Property SqlPassword() As String
+            Get
+                Return CType(Me("SqlPassword"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
