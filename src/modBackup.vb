@@ -84,15 +84,15 @@ Module modBackup
 
         With modBackup.oBackup
 
-            .Files() = fle
-            .Database() = _DATABASE
-            .BackupSetName() = _USER
-            .BackupSetDescription() = "Backup from TotalFish application"
+            .Files = fle
+            .Database = _DATABASE
+            .BackupSetName = _USER
+            .BackupSetDescription = "Backup from TotalFish application"
 
             oSQLServer.Connect(_INSTANCE, _USER, _PWD)
-            .TruncateLog = "3"
+            .TruncateLog = 3
             ' Initialize overwrites any backup sets already in fle instead of appending.
-            .Initialize() = "True"
+            .Initialize = True
 
             ' Raises a percent event every 5 percent.
             .PercentCompleteNotification = 5
@@ -111,8 +111,8 @@ Module modBackup
         On Error Resume Next
         Err.Number = 0
         With modBackup.oRestore
-            .Files() = fle
-            .Database() = _DATABASE
+            .Files = fle
+            .Database = _DATABASE
             ' Replaces an existing database of the same name.
             .ReplaceDatabase = True
             oSQLServer.Connect(_INSTANCE, _USER, _PWD)
@@ -130,7 +130,7 @@ Module modBackup
         MsgBox(message)
     End Sub
 
-    Public Sub obackup_Percentage(ByVal message As String, ByVal percent As Integer) Handles oBackup.PercentComplete
+    Public Sub oBackup_Percentage(ByVal message As String, ByVal percent As Integer) Handles oBackup.PercentComplete
 
         frmProgress.ProgressBar1.Value = percent
 
