@@ -115,8 +115,6 @@ Public Class frmProgress
 
         Dim dirInfo2 As New DirectoryInfo("C:\Temp\TotalFishv2")
         Dim fileInfo2 As FileInfo
-        Dim msgText As String = Nothing
-        Dim msgVert As Integer = 0
 
         'Get a listing of files in this folder. 
         For Each fileInfo2 In dirInfo2.GetFiles("*.*")
